@@ -568,7 +568,7 @@ Public Class fmMain
             gainf = CSng(offset_cal_filt * 1.2)  'offset_resolution
             If gainf < -300 Then gainf = -300
             If gainf > 300 Then gainf = 300
-            lb_offset.Text = gainf.ToString("0.0 mv")
+            lb_offset.Text = gainf.ToString("0.0 mV")
             RemoveHandler tb_offset.ValueChanged, AddressOf Me.tb_offset_ValueChanged
             tb_offset.Value = offset_cal_filt
             AddHandler tb_offset.ValueChanged, AddressOf Me.tb_offset_ValueChanged
