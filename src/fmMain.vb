@@ -34,7 +34,7 @@ Public Class fmMain
     'DEVICE MANAGEMENT
     Private Declare Function ls_devicecount Lib "usblc32.dll" () As Byte
     Private Declare Function ls_currentdeviceindex Lib "usblc32.dll" () As Int32
-    Private Declare Function ls_opendevicebyindex Lib "usblc32.dll" (ByVal Index As UInt16) As UInt32
+    Private Declare Function ls_opendevicebyindex Lib "usblc32.dll" (ByVal Index As Int32) As UInt32
     Private Declare Function ls_opendevicebyserial Lib "usblc32.dll" (ByVal Index As String) As UInt32
     Private Declare Function ls_closedevice Lib "usblc32.dll" () As UInt32
     'DATA ROUTING
@@ -326,7 +326,7 @@ Public Class fmMain
         End If
     End Sub
 
-    Private Sub fmMain_Leave(sender As Object, e As System.EventArgs) Handles MyBase.Leave
+    Private Sub fmMain_Leave(sender As Object, e As System.EventArgs) Handles MyBase.Leave, MyBase.FormClosed
         If ls_currentdeviceindex() >= 0 Then
             'close the device before leaving!!!
             ls_closedevice()
