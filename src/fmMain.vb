@@ -520,6 +520,23 @@ Public Class fmMain
         slb1.Text = ls_geterrorstring(ldwResult)
     End Sub
 
+    Private Sub btn_info_Click(sender As Object, e As System.EventArgs) Handles btn_info.Click
+        Dim ldwResult As UInt32
+        Dim wVersion As UInt16
+        Dim wSensorType As UInt16
+        Dim wPixelCount As UInt16
+        Dim n As Int32 = ls_currentdeviceindex()
+        ldwResult = ls_getmcu2version(wVersion, 10)
+        If ldwResult = RET_OK Then
+            ls_getsensortype(wSensorType, wPixelCount)
+            MessageBox.Show(ls_getvendorname(n) & " " & ls_getproductname(n) & " " & ls_getserialnumber(n) & vbCrLf & _
+                            "MCU1 firmware: " & Hex(ls_getmcu1version(n)) & vbCrLf & _
+                            "MCU2 firmware: " & Hex(wVersion) & vbCrLf & _
+                            "Sensor: " & ls_getsensorname(wSensorType) & ", " & wPixelCount & " pixels", "Info")
+        End If
+        slb1.Text = ls_geterrorstring(ldwResult)
+    End Sub
+
     ''' <summary>
     ''' Copies the device's settings into the controls. Each control is changed only when its read
     ''' returns RET_OK, and each handler is detached while setting it so the value is not written

@@ -97,6 +97,9 @@ int32_t ls_enumdevices(void)
 
 char *ls_getproductname(int32_t index) { return text("Line Camera %d", index + 1); }
 char *ls_getserialnumber(int32_t index) { return text("SN%04d", index); }
+char *ls_getvendorname(int32_t index) { return text("Stand-in vendor", index); }
+uint16_t ls_getmcu1version(int32_t index) { return 0x0100 + index; }
+char *ls_getsensorname(uint16_t type) { return text("Line sensor, type %d", type); }
 int32_t ls_currentdeviceindex(void) { return current; }
 
 uint32_t ls_opendevicebyindex(int32_t index)
@@ -215,5 +218,20 @@ uint32_t ls_getstate(uint8_t *state, uint8_t timeout)
     update();
     *state = d->state;
     pthread_mutex_unlock(&mu);
+    return RET_OK;
+}
+
+uint32_t ls_getmcu2version(uint16_t *version, uint8_t timeout)
+{
+    OPEN_DEVICE;
+    *version = 0x0200 + current;
+    return RET_OK;
+}
+
+uint32_t ls_getsensortype(uint16_t *type, uint16_t *pixel_count)
+{
+    OPEN_DEVICE;
+    *pixel_count = packet_length / 2;
+    *type = *pixel_count;
     return RET_OK;
 }

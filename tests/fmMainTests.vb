@@ -248,6 +248,35 @@ Public Class fmMainTests
     End Sub
 
     <Fact>
+    Public Sub Info_ShowsTheOpenCamerasDetails_OrOnlyTheDriversError()
+        WithForm(True,
+            Sub(form)
+                Dim boxes As New List(Of String)
+                Using timer As New Timer With {.Interval = 100}
+                    AddHandler timer.Tick,
+                        Sub()
+                            For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToArray()
+                                boxes.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or
+                                                                      Reflection.BindingFlags.Instance).GetValue(box)))
+                                box.Close()
+                            Next
+                        End Sub
+                    timer.Start()
+                    Click(form, "btn_info")
+                    Assert.Equal("OK", Status(form))
+                    Click(form, "btn_open")
+                    Click(form, "btn_info")
+                    Assert.Equal("NO DEVICE OPEN", Status(form))
+                    PumpUntil(Function() False, 0.3)
+                End Using
+                Assert.Equal(1, boxes.Count)
+                Assert.Contains("Line Camera 1 SN0000", boxes(0))
+                Assert.Contains("MCU2 firmware: 200", boxes(0))
+                Assert.Contains("2048 pixels", boxes(0))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ClosingTheWindow_ClosesTheCamera()
         WithForm(True,
             Sub(form)
