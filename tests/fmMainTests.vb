@@ -140,6 +140,9 @@ Public Class fmMainTests
     Public Sub FreeRunning_PlotsFramesUntilStopped()
         WithForm(True,
             Sub(form)
+                ' 20 frames a second, few enough that the frames plotted never keep DoEvents busy
+                Find(Of TextBox)(form, "txb_exptime").Text = "50000"
+                Click(form, "btn_exptime")
                 Assert.True(AcquireFrame(form, 2) > 0)
                 Assert.Equal("Stop", Find(Of Button)(form, "btn_start").Text)
                 Points(form).Clear()
