@@ -303,7 +303,6 @@ Public Class fmMain
         CreateGraph(zg1)
         'Private message identification
         Dim appname As String = "VB2008_USBLC_EXAM"
-        Dim ldwError As UInt32
 
         'set initial conditions
         RemoveHandler cb_mode.SelectedIndexChanged, AddressOf cb_mode_SelectedIndexChanged
@@ -322,7 +321,7 @@ Public Class fmMain
         If dwPrivateMsg <> RET_OK Then
             slb1.Text = "APPLICATION INITIALIZED"
         Else
-            slb1.Text = ls_geterrorstring(ldwError)
+            slb1.Text = "APPLICATION NOT INITIALIZED"
         End If
     End Sub
 
@@ -467,8 +466,14 @@ Public Class fmMain
     Private Sub btn_exptime_Click(sender As Object, e As System.EventArgs) Handles btn_exptime.Click
         Dim ldwResult As UInt32
         ' CInt throws on empty or non-numeric text, and a negative number fails the UInt32
-        ' conversion. The value is in µs, per the label.
-        Dim usi As UInt32 = CType(CInt(txb_exptime.Text), UInt32)
+        ' conversion: such text is refused in the status bar. The value is in µs, per the label.
+        Dim usi As UInt32
+        Try
+            usi = CType(CInt(txb_exptime.Text), UInt32)
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            slb1.Text = "INVALID EXPOSURE TIME"
+            Exit Sub
+        End Try
         ldwResult = ls_setinttime(usi, 10)
         slb1.Text = ls_geterrorstring(ldwResult)
     End Sub

@@ -168,7 +168,7 @@ Public Class fmMainTests
     End Sub
 
     <Fact>
-    Public Sub ExposureTime_IsSentAndRefusedWhenZero()
+    Public Sub ExposureTime_IsSentAndRefusedWhenZeroEmptyOrNegative()
         WithForm(True,
             Sub(form)
                 Dim peaks = {2000, 20000}.Select(
@@ -182,6 +182,11 @@ Public Class fmMainTests
                 Find(Of TextBox)(form, "txb_exptime").Text = "0"
                 Click(form, "btn_exptime")
                 Assert.Equal("VALUE OUT OF RANGE", Status(form))
+                For Each entry In {"", "-5"}
+                    Find(Of TextBox)(form, "txb_exptime").Text = entry
+                    Click(form, "btn_exptime")
+                    Assert.Equal("INVALID EXPOSURE TIME", Status(form))
+                Next
             End Sub)
     End Sub
 
