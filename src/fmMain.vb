@@ -35,7 +35,7 @@ Public Class fmMain
     Private Declare Function ls_devicecount Lib "usblc32.dll" () As Byte
     Private Declare Function ls_currentdeviceindex Lib "usblc32.dll" () As Int32
     Private Declare Function ls_opendevicebyindex Lib "usblc32.dll" (ByVal Index As Int32) As UInt32
-    Private Declare Function ls_opendevicebyserial Lib "usblc32.dll" (ByVal Index As String) As UInt32
+    Private Declare Function ls_opendevicebyserial Lib "usblc32.dll" (ByVal SerialNumber As String) As UInt32
     Private Declare Function ls_closedevice Lib "usblc32.dll" () As UInt32
     'DATA ROUTING
     Private Declare Function ls_waitforpipe Lib "usblc32.dll" (ByVal dwTimeOut As UInt32) As UInt32
